@@ -3,8 +3,8 @@ Imports POSMySQL.POSControl
 
 Public Class pRoMiSeID
     ''' <summary>
-    ''' Member order fixes the enum values at 0 to 7. The transaction overload maps them to 1 to 8
-    ''' for IDRange instead.
+    ''' Member order fixes the enum values at 0 to 7. Both overloads look them up in IDRange as
+    ''' IDRangeTypeID 1 to 8.
     ''' </summary>
     Enum IDRangeType
         ProductGroup
@@ -54,7 +54,7 @@ Public Class pRoMiSeID
         End If
 
         'Get checking Range
-        sCommand = "Select * From IDRange Where IDRangeTypeID = " & IDType & " AND ProductLevelID = " & productLevelID
+        sCommand = "Select * From IDRange Where IDRangeTypeID = " & (IDType + 1) & " AND ProductLevelID = " & productLevelID
         dt = DBUtil.List(sCommand, objCnn)
 
         If dt.Rows.Count = 0 Then

@@ -44,8 +44,10 @@ Public Class GetNewIDTests
     End Sub
 
     <Fact>
-    Public Sub EmptyTableStartsAtOneOrAtMinID()
+    Public Sub EmptyTableStartsAtMinIDOfItsOwnRangeRowElseOne()
         AddRange(3, 500, 502)
+        Assert.Equal(500, IDs.GetNewID(cnn, 1, IDs.IDRangeType.Products))
+        Assert.Equal(1, IDs.GetNewID(cnn, 1, IDs.IDRangeType.MemberGroup))
         trans = cnn.BeginTransaction()
         Assert.Equal(500, IDs.GetNewID(cnn, trans, 1, IDs.IDRangeType.Products))
         Assert.Equal(1, IDs.GetNewID(cnn, trans, 1, IDs.IDRangeType.MemberGroup))
