@@ -59,7 +59,7 @@ Public Class pRoMiSeID
 
         If dt.Rows.Count = 0 Then
             Return retID
-        ElseIf retID = 1 Then
+        ElseIf retID = 1 Or retID < dt.Rows(0).Item("MinID") Then
             Return dt.Rows(0).Item("MinID")
         ElseIf dt.Rows(0).Item("MaxID") = -1 Then
             Return retID
@@ -121,7 +121,7 @@ Public Class pRoMiSeID
 
         If dt.Rows.Count = 0 Then
             Return retID
-        ElseIf retID = 1 Then
+        ElseIf retID = 1 Or retID < dt.Rows(0).Item("MinID") Then
             Return dt.Rows(0).Item("MinID")
         ElseIf dt.Rows(0).Item("MaxID") = -1 Then
             Return retID

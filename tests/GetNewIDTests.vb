@@ -32,6 +32,8 @@ Public Class GetNewIDTests
     Public Sub PlainOverloadGivesMaxPlusOne()
         Exec("Insert Into Products (ProductID) Values (?), (?)", 4, 7)
         Assert.Equal(8, IDs.GetNewID(cnn, 1, IDs.IDRangeType.Products))
+        AddRange(3, 100, 200)
+        Assert.Equal(100, IDs.GetNewID(cnn, 1, IDs.IDRangeType.Products))
     End Sub
 
     <Fact>
@@ -41,6 +43,8 @@ Public Class GetNewIDTests
         trans = cnn.BeginTransaction()
         Exec("Insert Into Products (ProductID) Values (?)", 9)
         Assert.Equal(10, IDs.GetNewID(cnn, trans, 1, IDs.IDRangeType.Products))
+        Exec("Update IDRange Set MinID = ?", 50)
+        Assert.Equal(50, IDs.GetNewID(cnn, trans, 1, IDs.IDRangeType.Products))
     End Sub
 
     <Fact>
